@@ -27,6 +27,7 @@ Public Class CommandTests
     Public Sub Trial_after_its_date_is_refused()
         Settings("resetTrial") = "ok"
         Settings("TrialExDate") = Now.AddMinutes(-1)
+        Tryme = "trial" ' left by an earlier run: only what is chosen in the dialog counts
         Dim run As New CommandRun(Profile(1), "50,5" & vbLf & "200,0" & vbLf, Trial, Cold)
 
         Assert.Equal({"The trial period has expired."}, run.Messages)
