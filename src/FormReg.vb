@@ -12,7 +12,7 @@ Public Class FormReg
             RegVal = "ok"
             Me.Close()
         Else
-            MsgBox("The key is not valid.", MsgBoxStyle.Exclamation, "Selnebex by www.profilesections.example")
+            MsgBox("The key is not valid.", MsgBoxStyle.Exclamation, "Registration")
         End If
     End Sub
 
@@ -21,7 +21,7 @@ Public Class FormReg
             Tryme = "trial"
             Me.Close()
         Else
-            MsgBox("The trial period has expired.", MsgBoxStyle.Exclamation, "Selnebex by www.profilesections.example")
+            MsgBox("The trial period has expired.", MsgBoxStyle.Exclamation, "Registration")
         End If
     End Sub
 End Class

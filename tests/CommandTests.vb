@@ -50,7 +50,7 @@ Public Class CommandTests
         Dim run As New CommandRun(Open(1, 4, Rect(0, 0, 100, 50)), "50,5" & vbLf & "200,0" & vbLf, Trial, Cold)
 
         Assert.Single(run.Messages)
-        Assert.StartsWith("Selnebex only works if drawing units is set to <Decimal>", run.Messages(0))
+        Assert.EndsWith(" only works if drawing units is set to <Decimal> Please correct and re-run the macro.", run.Messages(0))
         Assert.Equal({"FormReg"}, run.Dialogs)
         Assert.Empty(run.Items)
     End Sub
