@@ -130,7 +130,7 @@ Public Class CommandTests
 
         Assert.Equal(12, run.Table.Rows)
         Assert.Equal("1184.00 gr/m", run.Value("Weight"))
-        Assert.Equal("100.00 mm", run.Value("External perimeter"))
+        Assert.Equal("108.00 mm", run.Value("External perimeter"))
         Assert.Equal("0.67 cm4", run.Value("Ix"))
     End Sub
 

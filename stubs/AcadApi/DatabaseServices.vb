@@ -265,8 +265,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     ''' <summary>
     ''' A region is a list of loops, each a polygon or a circle with a sign: subtracting adds the other
-    ''' region's loops with the opposite sign, uniting adds them as they are. Holes must lie inside and
-    ''' parts must not overlap, as the command uses them.
+    ''' region's loops with the opposite sign, uniting adds them as they are. For areas and moments, holes must lie
+    ''' inside and parts must not overlap, as the command uses them; exploding merges the loops into their outline.
     ''' </summary>
     Public Class Region
         Inherits Entity
@@ -368,17 +368,27 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             otherRegion.loops.Clear()
         End Sub
 
-        ''' <summary>A line for each edge of a polygon loop, a circle for each circle loop.</summary>
+        ''' <summary>
+        ''' The region's outline: its polygon loops merged as one union (each oriented by its sign, so positive loops fill and
+        ''' negative loops cut holes), a line for each edge; a circle for each circle loop.
+        ''' </summary>
         Public Sub Explode(entitySet As DBObjectCollection)
+            Dim paths As New PathsD
             For Each l As RegionLoop In loops
                 If l.Points Is Nothing Then
                     entitySet.Add(New Circle(New Point3d(l.Center.X, l.Center.Y, 0), l.Radius))
                 Else
-                    For i As Integer = 0 To l.Points.Count - 1
-                        Dim a As Point2d = l.Points(i), b As Point2d = l.Points((i + 1) Mod l.Points.Count)
-                        entitySet.Add(New Line(New Point3d(a.X, a.Y, 0), New Point3d(b.X, b.Y, 0)))
-                    Next
+                    Dim path As New PathD(l.Points.Select(Function(p) New PointD(p.X, p.Y)))
+                    If Clipper.IsPositive(path) <> (l.Sign > 0) Then path.Reverse()
+                    paths.Add(path)
                 End If
+            Next
+            ' Eight decimal places keep drawings in inches exact enough.
+            For Each path As PathD In Clipper.Union(paths, Nothing, FillRule.NonZero, 8)
+                For i As Integer = 0 To path.Count - 1
+                    Dim a As PointD = path(i), b As PointD = path((i + 1) Mod path.Count)
+                    entitySet.Add(New Line(New Point3d(a.x, a.y, 0), New Point3d(b.x, b.y, 0)))
+                Next
             Next
         End Sub
 
