@@ -965,7 +965,7 @@ Public Class SectionTableMacro
                 IxL = Format(IxL / 10000, "###0.00")
                 IxR = Format(IxR / 10000, "###0.00")
 
-                Weight = OuterArea * 2.7 + InnerArea * 2.7
+                Weight = OuterArea * My.Settings("AluminiumDensity") + InnerArea * My.Settings("AluminiumDensity")
 
                 If Math.Abs(finalExtents.MinPoint.Coordinate(1) - finalCentroid.Coordinate(1)) > Math.Abs(finalCentroid.Coordinate(1) - finalExtents.MaxPoint.Coordinate(1)) Then
                     yMax = Math.Abs(finalExtents.MinPoint.Coordinate(1) - finalCentroid.Coordinate(1)) / 10
@@ -1210,8 +1210,8 @@ Public Class SectionTableMacro
             origin = New Point3d(centroid.Coordinate(0), centroid.Coordinate(1), 0)
             moments = acRegionio.AreaProperties(origin, xDir, yDir).MomentsOfInertia
 
-            Ix = Format(moments.Coordinate(0), "###0.00")
-            Iy = Format(moments.Coordinate(1), "###0.00")
+            Ix = Format(moments.Coordinate(0), "###0.0000")
+            Iy = Format(moments.Coordinate(1), "###0.0000")
 
             sglayer1 = "MEASUREMENT"
             msunits1 = ThisDrawing.GetVariable(sglayer1)
@@ -1687,9 +1687,10 @@ Torra:
         If Not (MyRegion1 Is Nothing) Then
             colPolyline = PolylineFromRegion(MyRegion1)
             For Each obj As Entity In colPolyline
-                Dim pline As Polyline = DirectCast(obj, Polyline)
-                If y < pline.Length Then
-                    y = pline.Length
+                Dim pline As Polyline = TryCast(obj, Polyline)
+                Dim length As Double = If(pline Is Nothing, DirectCast(obj, Circle).Circumference, pline.Length)
+                If y < length Then
+                    y = length
                 End If
             Next
         End If
@@ -1710,6 +1711,7 @@ Torra:
                 Dim numInvalid As Integer = 0
                 Dim idxStart As Integer = -1
                 For icurve As Integer = 0 To eCol.Count - 1
+                    If icurve >= eCol.Count Then Exit For
                     ' Check for valid (open or closed) curves
                     Dim cv As Curve = TryCast(eCol(icurve), Curve)
                     If cv Is Nothing Then

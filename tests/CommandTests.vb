@@ -132,6 +132,9 @@ Public Class CommandTests
         Assert.Equal("1184.00 gr/m", run.Value("Weight"))
         Assert.Equal("108.00 mm", run.Value("External perimeter"))
         Assert.Equal("0.67 cm4", run.Value("Ix"))
+
+        Dim inches As New CommandRun(Open(0, 2, Rect(0, 0, 4, 1), Rect(1, 1, 3, 1.4)), input.Replace("20,14", "2,1.4").Replace("20,0", "2,0"), Trial, "RadioThermoSimple+ButtonOK")
+        Assert.Equal("0.6707 in4", inches.Value("Ix"))
     End Sub
 
     <Fact>
@@ -190,5 +193,12 @@ Public Class PublicCallTests
         region.BooleanOperation(BooleanOperationType.BoolSubtract, Region.CreateFromCurves(New DBObjectCollection From {hole}).Item(0))
 
         Assert.Equal(300.0, SectionTableMacro.RegionToPolyline(region))
+
+        Open(1, 2, Circ(50, 25, 60))
+        Console.SetIn(New IO.StringReader("110,25" & vbLf))
+        Console.SetOut(New IO.StringWriter())
+        Dim tube As Region = Region.CreateFromCurves(New DBObjectCollection From {New Transaction().GetObject(SectionTableMacro.GetEntity().ObjectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)}).Item(0)
+        tube.BooleanOperation(BooleanOperationType.BoolSubtract, Region.CreateFromCurves(New DBObjectCollection From {hole}).Item(0))
+        Assert.Equal(120 * Math.PI, SectionTableMacro.RegionToPolyline(tube), 6)
     End Sub
 End Class

@@ -172,6 +172,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return Math.PI * Radius * Radius
             End Get
         End Property
+        Public ReadOnly Property Circumference As Double
+            Get
+                Return 2 * Math.PI * Radius
+            End Get
+        End Property
         Public Overrides ReadOnly Property StartPoint As Point3d
             Get
                 Return New Point3d(Center.X + Radius, Center.Y, 0)
